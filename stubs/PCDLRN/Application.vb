@@ -21,8 +21,9 @@ Public Class Application
     End Function
 
     Public Function GetRegistryString(Section As String, Entry As String, DefaultValue As String) As String
+        Dim Value As String = Nothing
         SyncLock Registry
-            If Registry.ContainsKey(Section & "\" & Entry) Then Return Registry(Section & "\" & Entry)
+            If Registry.TryGetValue(Section & "\" & Entry, Value) Then Return Value
         End SyncLock
         Return DefaultValue
     End Function
