@@ -33,8 +33,8 @@ Public Class Form1
             End If
             TimerProcessActive.Enabled = True
             If File.Exists(My.Application.Info.DirectoryPath & "\OutputFolder.ini") Then
-                ' The whole file content is used as the folder path.
-                sOutputFolder = File.ReadAllText(My.Application.Info.DirectoryPath & "\OutputFolder.ini")
+                ' The file content, trimmed of spaces and line breaks, is the folder path.
+                sOutputFolder = File.ReadAllText(My.Application.Info.DirectoryPath & "\OutputFolder.ini").Trim()
             Else
                 sOutputFolder = "C:\Temp"
                 ' The default is written on first run so the folder can be edited later.
@@ -151,7 +151,11 @@ Public Class Form1
         Try
             If ProcessActive("PCDLRN") Then
                 If Not bWasConnected Then
+                    ' The timer waits while PcdConnect runs, so a failed connection shows one error
+                    ' box at a time.
+                    TimerProcessActive.Enabled = False
                     PcdConnect()
+                    TimerProcessActive.Enabled = True
                 End If
             Else
                 lblStatus.BackColor = Color.Red
@@ -267,9 +271,10 @@ Public Class Form1
             ' is read.
             Thread.Sleep(3000)
             lblProbeName.Text = "Reading JSON..."
-            ' If the registry value is missing, this becomes an empty string rather than
-            ' "NoSelected", so an empty name is shown and written.
+            ' A missing or empty registry value becomes "NoSelected", so the probe from the load
+            ' command is saved instead of an empty name.
             sMySelectedProbe = PcdApp.GetRegistryString("USER_Option", "LastProbeFile", "")
+            If sMySelectedProbe = "" Then sMySelectedProbe = "NoSelected"
             lblProbeName.Text = sMySelectedProbe
             lblProbeName.BackColor = Color.Blue
             lblProbeName.ForeColor = Color.White

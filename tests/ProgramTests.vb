@@ -83,6 +83,8 @@ Public Class ProgramTests
 
     <Fact>
     Public Sub MarkedLoadProbeOnAMachineIsRecorded()
+        ' An edited OutputFolder.ini may end with a line break and spaces.
+        File.AppendAllText(Path.Combine(ProgramFolder, "OutputFolder.ini"), vbCrLf & "  ")
         StartHost()
         StartProgram()
         LoadProbe("T1A0B0")
