@@ -1,4 +1,3 @@
-'============================Form1.Designer================================
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class Form1
     Inherits System.Windows.Forms.Form
@@ -105,4 +104,3 @@ Partial Class Form1
     Friend WithEvents TimerBackColor As Timer
     Friend WithEvents TimerProbeSelectionDialog As Timer
 End Class
-'===================================End Form1.Designer======================================

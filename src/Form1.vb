@@ -1,5 +1,3 @@
-'============================Form1================================
-
 Imports System.IO
 Imports System.Threading
 
@@ -299,4 +297,3 @@ Public Class Form1
     End Sub
 
 End Class
-'===================================End Form1======================================
