@@ -132,13 +132,13 @@ Public Class Form1
         End Try
     End Sub
 
-    Public Shared Function ProcessActive(Optional ProzesID As String = "PCDLRN") As Boolean
+    Public Shared Function ProcessActive(Optional ProcessName As String = "PCDLRN") As Boolean
 
         ' Prüft ob eine Prozess vorhanden ist
         Try
             ' The process name is given without ".exe". On an exception a message is shown and
             ' False is returned.
-            Return Process.GetProcessesByName(ProzesID).Length > 0
+            Return Process.GetProcessesByName(ProcessName).Length > 0
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
