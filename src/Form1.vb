@@ -17,7 +17,7 @@ Public Class Form1
     Private bPcdClosed As Boolean
     Private sOutputFolder As String
     Private bProbeChangeStarted As Boolean
-    Private bProbeSelectionDialogCLosed As Boolean
+    Private bProbeSelectionDialogClosed As Boolean
 
     Private WithEvents PcdAppEvents As PCDLRN.ApplicationObjectEvents
 
@@ -63,7 +63,7 @@ Public Class Form1
             bPcdClosed = False
             TimerPcdmisClosed.Interval = 1000
             TimerPcdmisClosed.Enabled = True
-            bProbeSelectionDialogCLosed = False
+            bProbeSelectionDialogClosed = False
             TimerProbeSelectionDialog.Interval = 1000
             TimerProbeSelectionDialog.Enabled = True
             lblStatus.BackColor = Color.Green
@@ -245,7 +245,7 @@ Public Class Form1
                 lblProbeName.Text = "Waiting for JSON..."
             End If
             ' Only a flag is set here; TimerProbeSelectionDialog picks it up within about 1 s.
-            bProbeSelectionDialogCLosed = True
+            bProbeSelectionDialogClosed = True
         End If
     End Sub
 
@@ -287,8 +287,8 @@ Public Class Form1
     Private Sub TimerProbeSelectionDialog_Tick(sender As Object, e As EventArgs) Handles TimerProbeSelectionDialog.Tick
         Try
 
-            If bProbeSelectionDialogCLosed Then
-                bProbeSelectionDialogCLosed = False
+            If bProbeSelectionDialogClosed Then
+                bProbeSelectionDialogClosed = False
                 PcdProbeSelectionDialogClosed()
             End If
         Catch ex As Exception
